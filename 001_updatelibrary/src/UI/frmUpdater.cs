@@ -50,37 +50,6 @@ namespace updatelibrary.UI
             this.localInfoFile = _file;
             this.pbInstall.Maximum = _file.UpdateFileCollection.Count * 100;
             this.baseUrl = _baseUrl;
-
-            // Freischaltinfos abrufen
-            if (!String.IsNullOrEmpty(Freischaltpfad))
-            {
-                Installationsrueckmeldung installationsrueckmeldung = new Installationsrueckmeldung();
-                installationsrueckmeldung.GetFreischaltinfos();
-                Freischaltlevel = installationsrueckmeldung.GetFreischaltlevel;
-            }
-            else
-            {
-                Freischaltlevel = "Freischaltlevel=nicht vorhanden";
-            }
-
-                if (_file.UpdateFileCollection.Count != 0)
-                {
-                    foreach (UpdateFileInfo info in _file.UpdateFileCollection)
-                    {
-                        string strFullSpecialFolderPath = getSpecialFolder(info.SpecialFolder);
-                        string strFileDestinationFolder = Path.Combine(info.destinationFolder, info.name);
-                        strFileDestinationFolder = Path.Combine(strFullSpecialFolderPath, strFileDestinationFolder);
-
-                    if ((Freischaltlevel == "Freischaltlevel=1" || Freischaltlevel == "Freischaltlevel=0" || Freischaltlevel == "") && info.name == UpdateHistoryPDFName)
-                    { }
-                    else
-                    {
-                        lvItem = new ListViewItem(new string[] {info.name, "Waiting...",
-                                strFileDestinationFolder,info.action, info.Link, info.description });
-                        this.lvItems.Items.Add(lvItem);
-                    }
-                }
-                }
             }
 
 
@@ -486,6 +455,41 @@ namespace updatelibrary.UI
 
             private void frmUpdater_Load(object sender, EventArgs e)
         {
+            // Freischaltinfos abrufen
+            if (!String.IsNullOrEmpty(Freischaltpfad))
+            {
+                Installationsrueckmeldung installationsrueckmeldung = new Installationsrueckmeldung()
+                {
+                    secure_key = this.secure_key,
+                    Freischaltpfad = this.Freischaltpfad,
+                };
+                installationsrueckmeldung.GetFreischaltinfos();
+                Freischaltlevel = installationsrueckmeldung.GetFreischaltlevel;
+            }
+            else
+            {
+                Freischaltlevel = "Freischaltlevel=nicht vorhanden";
+            }
+
+                if (localInfoFile.UpdateFileCollection.Count != 0)
+                {
+                    foreach (UpdateFileInfo info in localInfoFile.UpdateFileCollection)
+                    {
+                        string strFullSpecialFolderPath = getSpecialFolder(info.SpecialFolder);
+                        string strFileDestinationFolder = Path.Combine(info.destinationFolder, info.name);
+                        strFileDestinationFolder = Path.Combine(strFullSpecialFolderPath, strFileDestinationFolder);
+
+                    if ((Freischaltlevel == "Freischaltlevel=1" || Freischaltlevel == "Freischaltlevel=0" || Freischaltlevel == "") && info.name == UpdateHistoryPDFName)
+                    { }
+                    else
+                    {
+                        lvItem = new ListViewItem(new string[] {info.name, "Waiting...",
+                                strFileDestinationFolder,info.action, info.Link, info.description });
+                        this.lvItems.Items.Add(lvItem);
+                    }
+                }
+                }
+
         for (int i = 0; i < lvItems.Items.Count; i++) 
         {
           ListViewItem currItem = lvItems.Items[i];
