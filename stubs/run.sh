@@ -24,7 +24,7 @@ up() {
     export DISPLAY=${DISPLAY:-:99}
 }
 down() {
-    [ -f "$run/pids" ] && kill $(cat "$run/pids") 2>/dev/null
+    [ ! -f "$run/pids" ] || kill $(cat "$run/pids") 2>/dev/null || true
     rm -f "$run/pids"
 }
 build() {
