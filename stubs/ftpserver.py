@@ -1,6 +1,9 @@
 """Stand-in for the update server www.updates.example: Debian's pyftpdlib serving the folder given
 as its argument on 127.0.0.1:21 to the user that the code sends. Mono sends SIZE without TYPE I, so
-every login starts in binary mode."""
+every login starts in binary mode. Once bound to port 21 it serves without root rights, as a server
+does, so a file that it cannot read fails to download."""
+import os
+import pwd
 import sys
 
 from pyftpdlib.authorizers import DummyAuthorizer
@@ -15,4 +18,9 @@ class Handler(FTPHandler):
 
 Handler.authorizer = DummyAuthorizer()
 Handler.authorizer.add_user("<ftp-user>", "<ftp-password>", sys.argv[1])
-FTPServer(("127.0.0.1", 21), Handler).serve_forever()
+server = FTPServer(("127.0.0.1", 21), Handler)
+if os.getuid() == 0:
+    nobody = pwd.getpwnam("nobody")
+    os.setgid(nobody.pw_gid)
+    os.setuid(nobody.pw_uid)
+server.serve_forever()

@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Threading;
 using Xunit;
 
 /// <summary>
@@ -52,5 +53,24 @@ public class LauncherTests : StandIns
 
         Assert.Contains("Update Fehler", WaitForMail("ConfigTool"));
         Assert.False(File.Exists(Installed("tool.txt")));
+    }
+
+    /// <summary>
+    /// The tool runs before the launcher starts. Yes on the restart prompt, pressed through xdotool,
+    /// still restarts the launcher, which deletes the .old file that the update put in its folder.
+    /// </summary>
+    [Fact]
+    public void YesRestartsTheLauncherWhenTheToolWasAlreadyRunning()
+    {
+        RunLauncher();
+        Publish("UpdateInfo.dat", "1.47.0.0", Item("marker.old", "copy", "new"), new updatelibrary.Data.UpdateFileInfo("UpdateInfo.dat", "", UpdateDir, "delete file", "", ""));
+
+        using (Process yes = Process.Start("xdotool", "search --sync --onlyvisible --name \"^The updates were successfully installed$\" sleep 1 windowfocus key Return"))
+        {
+            RunLauncher();
+            Assert.True(yes.WaitForExit(10000));
+        }
+        for (int i = 0; i < 300 && File.Exists(Installed("marker.old")); i++) Thread.Sleep(100);
+        Assert.False(File.Exists(Installed("marker.old")));
     }
 }

@@ -19,7 +19,7 @@ using Xunit;
 public abstract class StandIns : IDisposable
 {
     protected static readonly string UpdateDir = Path.Combine(Environment.GetEnvironmentVariable("FTP_ROOT"), "ConfigTool", "Update");
-    static readonly string FilesDir = Path.Combine(Environment.GetEnvironmentVariable("FTP_ROOT"), "ConfigTool", "Files");
+    protected static readonly string FilesDir = Path.Combine(Environment.GetEnvironmentVariable("FTP_ROOT"), "ConfigTool", "Files");
     static readonly string MailDir = Path.Combine(Environment.GetEnvironmentVariable("MAIL_DIR"), "new");
     protected readonly string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
     readonly string startDir = Environment.CurrentDirectory;
@@ -83,7 +83,7 @@ public abstract class StandIns : IDisposable
     }
 
     /// <summary>
-    /// Runs action while answering the restart prompt with the button named answer.
+    /// Runs action while answering the restart prompt with the button named answer, and an error box with OK.
     /// </summary>
     protected static void Answering(string answer, Action action)
     {
@@ -91,8 +91,8 @@ public abstract class StandIns : IDisposable
         {
             timer.Tick += (s, e) =>
             {
-                foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f.Text == "The updates were successfully installed").ToList())
-                    form.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == answer).PerformClick();
+                foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f.Text == "The updates were successfully installed" || f.Text == "").ToList())
+                    form.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == answer || b.Text == "OK").PerformClick();
             };
             timer.Start();
             action();

@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Security.Cryptography;
 using System.Linq;
@@ -42,6 +43,18 @@ public class UpdaterTests : StandIns
         string mail = WaitForMail("Job6");
         Assert.Contains("[Update Info]\nVersion=1.47.0.0\nPackageVersion=1.47.0.0", mail);
         Assert.Contains("Updater Version=" + typeof(Updater).Assembly.GetName().Version, mail);
+    }
+
+    [Fact]
+    public void FailedDownloadKeepsTheInstalledFile()
+    {
+        File.WriteAllText(Installed("tool.txt"), "old");
+        Publish("UpdateInfo.dat", "1.47.0.0", Item("tool.txt", "copy", "new"));
+        Process.Start("chmod", "0 " + Path.Combine(FilesDir, "tool.txt")).WaitForExit();
+
+        Answering("No", ForTool("Failed").CheckForUpdates);
+
+        Assert.Equal("old", File.ReadAllText(Installed("tool.txt")));
     }
 
     [Fact]

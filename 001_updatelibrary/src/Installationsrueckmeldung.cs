@@ -256,12 +256,14 @@ namespace updatelibrary
 
                 mail.Attachments.Add(attachment);
 
-                SmtpClient client = new SmtpClient("mail.your-server.de");
+                using (mail)
+                using (SmtpClient client = new SmtpClient("mail.your-server.de"))
+                {
+                    client.DeliveryMethod = SmtpDeliveryMethod.Network;
 
-                client.DeliveryMethod = SmtpDeliveryMethod.Network;
-
-                client.Credentials = new NetworkCredential("mailuser@vendor.example", "<smtp-password>");
-                client.Send(mail);
+                    client.Credentials = new NetworkCredential("mailuser@vendor.example", "<smtp-password>");
+                    client.Send(mail);
+                }
             }
             catch (Exception ex)
             { }

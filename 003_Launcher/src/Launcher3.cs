@@ -104,9 +104,16 @@ namespace Launcher
                     u.CheckForUpdates();
                     if (updatelibrary.UI.frmUpdater.status())
                     {
-                        // p.Kill throws when p was never started because the tool was already
-                        // running; the catch then exits instead of restarting.
-                        p.Kill();
+                        // Kill only starts ending the tool; waiting keeps the restarted launcher from finding
+                        // it still running. When the tool was already running, p was never started (or it
+                        // has exited since), and the launcher restarts all the same.
+                        try
+                        {
+                            p.Kill();
+                            p.WaitForExit();
+                        }
+                        catch (InvalidOperationException)
+                        { }
                         System.Windows.Forms.Application.Restart();
                     }
                 }
@@ -135,8 +142,9 @@ namespace Launcher
                     p.Start();
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                MessageBox.Show(ex.Message);
             }
         }
         private void btn_start_Click(object sender, EventArgs e)

@@ -388,15 +388,6 @@ namespace updatelibrary.UI
                 }
 
                 downloadClient.DownloadFileAsync(new Uri(uriString), destination);
-
-                try
-                {
-                    if (File.Exists(destination + ".old"))
-                    {
-                        File.Delete(destination + ".old");
-                    }
-                }
-                catch { }
                
                
                 
@@ -405,6 +396,28 @@ namespace updatelibrary.UI
 
             private void downloadClient_DownloadFileCompleted(object sender, AsyncCompletedEventArgs e)
             {
+                ((WebClient)sender).Dispose();
+                string destination = lvItems.Items[index].SubItems[2].Text;
+                if (e.Error != null)
+                {
+                    // the download failed: the file kept as .old goes back in its place
+                    File.Delete(destination);
+                    if (File.Exists(destination + ".old"))
+                    {
+                        File.Move(destination + ".old", destination);
+                    }
+                    MessageBox.Show(e.Error.Message);
+                    Close();
+                    return;
+                }
+                try
+                {
+                    if (File.Exists(destination + ".old"))
+                    {
+                        File.Delete(destination + ".old");
+                    }
+                }
+                catch { }
               pbInstall.Increment(100);
                 this.pbDownload.Value = 0;
 
@@ -440,7 +453,7 @@ namespace updatelibrary.UI
             {
                 double downloadBits = double.Parse(e.BytesReceived.ToString());
                 double downloadBitsTotal = length;
-                double percentage = (downloadBits / downloadBitsTotal) * 100;
+                double percentage = downloadBitsTotal == 0 ? 100 : (downloadBits / downloadBitsTotal) * 100;
 
                 int currentvalue = int.Parse(Math.Truncate(percentage).ToString());
                 pbDownload.Value = int.Parse(Math.Truncate(percentage).ToString());
@@ -527,6 +540,7 @@ namespace updatelibrary.UI
                 try
                 {
                     FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                    response.Close();
                     return true;
                 }
                 catch
@@ -556,7 +570,7 @@ namespace updatelibrary.UI
                     }
                     else
                     {
-                        string lastAction = lvItems.Items[index - 1].SubItems[3].Text;
+                        string lastAction = index > 0 ? lvItems.Items[index - 1].SubItems[3].Text : "";
                         if (lastAction != "setup")
                         {
                             DialogResult result =
