@@ -9,7 +9,7 @@ set -eu
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 run=$PWD/.run
-bin=$PWD/003_Launcher/src/bin/Debug/net48
+bin=$PWD/Launcher/src/bin/Debug/net48
 export FTP_ROOT=$run/ftp MAIL_DIR=$run/mail INSTALL_DIR=$bin
 
 up() {
