@@ -16,7 +16,8 @@ up() {
     mkdir -p "$FTP_ROOT/ConfigTool/Update"
     grep -q www.updates.example /etc/hosts || echo "127.0.0.1 www.updates.example mail.your-server.de" >> /etc/hosts
     if [ ! -f "$run/pids" ]; then
-        [ -n "${DISPLAY:-}" ] || { Xvfb :99 -nolisten tcp >/dev/null 2>&1 & echo $! >> "$run/pids"; }
+        # -noreset: when its last client leaves, Xvfb resets and drops the launcher that restarts itself
+        [ -n "${DISPLAY:-}" ] || { Xvfb :99 -nolisten tcp -noreset >/dev/null 2>&1 & echo $! >> "$run/pids"; }
         /usr/bin/python3 stubs/ftpserver.py "$FTP_ROOT" >"$run/ftp.log" 2>&1 & echo $! >> "$run/pids"
         /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox "$MAIL_DIR" & echo $! >> "$run/pids"
         sleep 1
