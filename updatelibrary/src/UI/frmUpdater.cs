@@ -451,12 +451,12 @@ namespace updatelibrary.UI
 
             private void downloadClient_DownloadProgressChanged(object sender, DownloadProgressChangedEventArgs e)
             {
-                double downloadBits = double.Parse(e.BytesReceived.ToString());
+                double downloadBits = e.BytesReceived;
                 double downloadBitsTotal = length;
                 double percentage = downloadBitsTotal == 0 ? 100 : (downloadBits / downloadBitsTotal) * 100;
 
-                int currentvalue = int.Parse(Math.Truncate(percentage).ToString());
-                pbDownload.Value = int.Parse(Math.Truncate(percentage).ToString());
+                int currentvalue = (int)percentage;
+                pbDownload.Value = currentvalue;
                 this.Invoke((MethodInvoker)(() =>
                     {
 
@@ -509,13 +509,11 @@ namespace updatelibrary.UI
           //get values from item
           string currName = currItem.SubItems[0].Text;
           baseUrl = currItem.SubItems[4].Text;
-          string destination = lvItems.Items[index].SubItems[2].Text;
           string uriString = string.Format(@"{0}{1}", baseUrl, currName);
           string action = lvItems.Items[i].SubItems[3].Text;
           if ((action == "setup") || (action == "start") || (action == "copy"))
           {
-            Boolean actions = GetRequest(uriString);
-            if (actions == false)
+            if (!GetRequest(uriString))
             {
               Installationsrueckmeldung installationsrueckmeldung = new Installationsrueckmeldung()
               {
@@ -553,10 +551,8 @@ namespace updatelibrary.UI
             {
                 try
                 {
-                    Version tmpUpdaterVersion = Version.Parse("0.0.0.0");
-                    Version tmpUpdaterPackageVersion = Version.Parse("0.0.0.0");
-                    tmpUpdaterVersion = Version.Parse(this.localInfoFile.VersionString);
-                    tmpUpdaterPackageVersion = Version.Parse(this.localInfoFile.PackageVersionString);
+                    Version newVersion = Version.Parse(this.localInfoFile.VersionString);
+                    Version newPackageVersion = Version.Parse(this.localInfoFile.PackageVersionString);
                     pbDownload.Value = 100;
                     this.SetStatus("Finished!");
                     if (UpdateforUpdater)
@@ -592,7 +588,7 @@ namespace updatelibrary.UI
                         secure_key = this.secure_key,
                         Configpfad = this.Configpfad,
                     };
-                    installationsrueckmeldung.sendInfoMail(this.ProcessName, "Update", tmpUpdaterVersion, tmpUpdaterPackageVersion, this.UpdaterVersion,this.UpdaterPackageVersion);
+                    installationsrueckmeldung.sendInfoMail(this.ProcessName, "Update", newVersion, newPackageVersion, this.UpdaterVersion,this.UpdaterPackageVersion);
                     Close();
 
                 }
