@@ -136,16 +136,10 @@ namespace updatelibrary
             get { return Freischaltlevel; }
         }
 
-        public void sendInfoMail(string ProcessName, string Message, Version _VersionSoftware, Version _PackageVersionSoftware, Version _VersionUpdater, Version _PackageVersionUpdater)
+        public void sendInfoMail(string ProcessName, string Message, Version VersionSoftware, Version PackageVersionSoftware, Version VersionUpdater, Version PackageVersionUpdater)
         {
             try
             {
-                
-                Version VersionSoftware = _VersionSoftware;
-                Version PackageSoftware = _PackageVersionSoftware;
-                Version VersionUpdater = _VersionUpdater;
-                Version PackageVersionUpdater = _PackageVersionUpdater;
-
                 if ((!string.IsNullOrEmpty(Configpfad)) && File.Exists(Configpfad))
                 {
                     string[] Configline = System.IO.File.ReadAllLines(Configpfad);
@@ -157,8 +151,6 @@ namespace updatelibrary
                         }
                     }
                 }
-
-                MailMessage mail = new MailMessage();
 
                 string GivenName = "___";
                 string LastName = "___";
@@ -178,7 +170,7 @@ namespace updatelibrary
                     FromAdress = UserInstallationInfo[14];
                 }
 
-                mail = new MailMessage(FromAdress, "Softwareinfo@vendor.example");
+                MailMessage mail = new MailMessage(FromAdress, "Softwareinfo@vendor.example");
 
                 mail.Subject = ProcessName + " Installationsinfo";
 
@@ -191,7 +183,7 @@ namespace updatelibrary
                             "es wurde eine Neuinstallation der " + ProcessName + " Software des Benutzers " +
                             GivenName + " " + LastName + Environment.NewLine + " durchgeführt." + Environment.NewLine + Environment.NewLine +
                             "[Installation Info]" + Environment.NewLine +
-                            "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageSoftware +
+                            "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageVersionSoftware +
 
                             Environment.NewLine +
                             "Updater Version=" + VersionUpdater +
@@ -203,7 +195,7 @@ namespace updatelibrary
                         mail.Body = "Hallo," + Environment.NewLine +
                             "es wurde ein Update der " + ProcessName + " Software des Benutzers " +
                             GivenName + " " + LastName + Environment.NewLine + " durchgeführt." + Environment.NewLine + Environment.NewLine +
-                            "[Update Info]" + Environment.NewLine + "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageSoftware +
+                            "[Update Info]" + Environment.NewLine + "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageVersionSoftware +
 
                              Environment.NewLine + 
                             "Updater Version=" + VersionUpdater +
@@ -216,7 +208,7 @@ namespace updatelibrary
                             "es wurde ein Update Fehler der " + ProcessName + " Software des Benutzers " +
                             GivenName + " " + LastName + Environment.NewLine + " erkannt. " +
                             "Möglicherweise fehlt min. eine Update Datei auf dem Server." + Environment.NewLine + Environment.NewLine +
-                            "[Update Info]" + Environment.NewLine + "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageSoftware +
+                            "[Update Info]" + Environment.NewLine + "Version=" + VersionSoftware + Environment.NewLine + "PackageVersion=" + PackageVersionSoftware +
                             Environment.NewLine +
                             "Updater Version=" + VersionUpdater +
                             Environment.NewLine + "Updater PackageVersion=" + PackageVersionUpdater;
@@ -227,7 +219,7 @@ namespace updatelibrary
                 }
 
                 UserInstallationInfo[16] = "Version=" + VersionSoftware;
-                UserInstallationInfo[17] = "PackageVersion=" + PackageSoftware;
+                UserInstallationInfo[17] = "PackageVersion=" + PackageVersionSoftware;
                 UserInstallationInfo[18] = "Updater Version=" + VersionUpdater;
                 UserInstallationInfo[19] = "Updater PackageVersion=" + PackageVersionUpdater;
 
@@ -244,7 +236,7 @@ namespace updatelibrary
 
                 System.Net.Mime.ContentType ct = new System.Net.Mime.ContentType();
                 ct.MediaType = System.Net.Mime.MediaTypeNames.Application.Octet;
-                string _name = LastName + " " + GivenName + " " + PackageSoftware + " " + FromAdress;
+                string _name = LastName + " " + GivenName + " " + PackageVersionSoftware + " " + FromAdress;
                 if (string.IsNullOrEmpty(_name))
                 {
                     _name = ProcessName + "Installation";
@@ -265,7 +257,7 @@ namespace updatelibrary
                     client.Send(mail);
                 }
             }
-            catch (Exception ex)
+            catch (Exception)
             { }
         }
 
