@@ -34,13 +34,13 @@ public class UpdaterTests : StandIns
         Directory.CreateDirectory(Installed("olddir/sub"));
         Publish("UpdateInfo.dat", "1.47.0.0", Item("tool.txt", "copy", "new"), Item("gone.txt", "delete file"), Item("olddir", "delete directory"));
 
-        Answering("Yes", ForTool("Job6").CheckForUpdates);
+        Answering("Yes", ForTool("Update").CheckForUpdates);
 
         Assert.Equal("new", File.ReadAllText(Installed("tool.txt")));
         Assert.False(File.Exists(Installed("gone.txt")));
         Assert.False(Directory.Exists(Installed("olddir")));
         Assert.True(frmUpdater.status());
-        string mail = WaitForMail("Job6");
+        string mail = WaitForMail("Update");
         Assert.Contains("[Update Info]\nVersion=1.47.0.0\nPackageVersion=1.47.0.0", mail);
         Assert.Contains("Updater Version=" + typeof(Updater).Assembly.GetName().Version, mail);
     }
@@ -100,9 +100,9 @@ public class UpdaterTests : StandIns
         File.WriteAllLines(Installed("config.dat"), user.Select(line => Encrypt(line, "secret")));
 
         new Installationsrueckmeldung { secure_key = "secret", Configpfad = Installed("config.dat") }
-            .sendInfoMail("Job7", "Installation", new Version(1, 46), new Version(1, 46, 1), new Version(1, 0), new Version(1, 0, 1));
+            .sendInfoMail("Installation", "Installation", new Version(1, 46), new Version(1, 46, 1), new Version(1, 0), new Version(1, 0, 1));
 
-        string mail = WaitForMail("Job7");
+        string mail = WaitForMail("Installation");
         Assert.Contains("From: max@customer.example", mail);
         Assert.Contains("Benutzers Max Mustermann", mail);
         Assert.Contains("Mustermann Max 1.46.1 max@customer.example.info", mail);
